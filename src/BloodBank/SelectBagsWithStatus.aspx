@@ -1,4 +1,4 @@
-<%@ Page Language="VB" AutoEventWireup="false" CodeFile="SelectBagsWithStatus.aspx.vb"
+<%@ Page Language="VB" AutoEventWireup="false" CodeBehind="SelectBagsWithStatus.aspx.vb"
     Inherits="BloodBank_SelectBagsWithStatus" EnableEventValidation="false" %>
 
 <!DOCTYPE html PUBLIC "-//W3C//DTD XHTML 1.0 Transitional//EN" "http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd">
@@ -138,7 +138,7 @@
         </asp:UpdateProgress>
         <div style="width: 100%; height: 100%; box-sizing: border-box;">
             <div style="">
-        <asp:UpdatePanel ID="UPDpanel" runat="server" style="width: 100%; height: 100%; box-sizing: border-box;">
+        <asp:UpdatePanel ID="UPDpanel" runat="server">
             <ContentTemplate>
                 <div style="width: 100%; height: 100%; box-sizing: border-box; padding: 7px;">
                     <table style="width: 97%; box-sizing: border-box; margin-top: -7px;" id="tblDiv">
