@@ -91,6 +91,8 @@ Public Class SelectBagsWithStatusTests
         Assert.Equal({"PR1003", "FF1003", "PC1003"}, Regex.Matches(table, "\b(?!WB)[A-Z]{2}\d{4}\b").Select(Function(m) m.Value))
         Assert.Contains("Platelet Concentrate", table)
         Assert.Contains("$(document).ready(function() {   callComponentsDialog();});", page.Html)
+        page.Search("01/12/2026", "31/12/2026")
+        Assert.Equal({"WB1004"}, page.Bags())
     End Sub
 
     <Fact>
