@@ -1,10 +1,11 @@
 #!/bin/bash
-# Builds the site and serves it through Mono's FastCGI server behind nginx, both on 127.0.0.1:
-# http://127.0.0.1:$PORT/BloodBank/SelectBagsWithStatus.aspx (PORT defaults to 8080, the
-# FastCGI server listens on PORT + 1). Ctrl+C stops both.
+# Installs the page's npm packages, builds the site and serves it through Mono's FastCGI server
+# behind nginx, both on 127.0.0.1: http://127.0.0.1:$PORT/BloodBank/SelectBagsWithStatus.aspx
+# (PORT defaults to 8080, the FastCGI server listens on PORT + 1). Ctrl+C stops both.
 set -e
 root=$(cd "$(dirname "$0")" && pwd)
 port=${PORT:-8080}
+npm install --prefix "$root/src" --no-audit --no-fund
 dotnet build "$root/src/App.vbproj" -nologo -v q
 run=$(mktemp -d)
 mkdir "$run/logs"

@@ -7,8 +7,11 @@
     <title>Blood Bank :: Display Bags With Status</title>
     <link rel="stylesheet" type="text/css" href="../css/EMRStyle.css" />
     <link rel="stylesheet" type="text/css" href="../css/EMRPatientRecord.css" />
-    <link href="../jqueryui/css/cupertino/jquery-ui-1.10.0.custom.css" rel="stylesheet" />
+    <link href="../node_modules/jquery-ui/dist/themes/cupertino/jquery-ui.min.css" rel="stylesheet" />
     <link rel="stylesheet" type="text/css" href="../CSS/jquery-DT-pagination.css" />
+    <script type="text/javascript" src="../node_modules/jquery/dist/jquery.min.js"></script>
+    <script type="text/javascript" src="../node_modules/jquery-ui/dist/jquery-ui.min.js"></script>
+    <script type="text/javascript" src="../js/datetimepicker.js"></script>
     <script type="text/javascript" language="Javascript">
         function OnlyNumbers(e) {
             if (window.event) evt = event;
@@ -30,6 +33,17 @@
                     ((iKeyCode >= 96) && (iKeyCode <= 105)) || iKeyCode == 8 || iKeyCode == 9 || iKeyCode == 37 || iKeyCode == 38 || iKeyCode == 39 || iKeyCode == 40 || (iKeyCode >= 186 && iKeyCode <= 191) || (iKeyCode == 16 || iKeyCode == 219) || iKeyCode == 46)
                 return true;
             return false;
+        }
+        // Shows a message of the code-behind to the user, titled with its kind (Warning, Info).
+        function ShowError(kind, message) {
+            $('<div></div>').text(message).dialog({ title: kind, modal: true,
+                buttons: { OK: function () { $(this).dialog('close'); } }
+            });
+        }
+        // Opens the dialog of a whole blood bag's separated components, whose table the
+        // code-behind puts into hiddivcontent.
+        function callComponentsDialog() {
+            $('#divComponents').html($('#<%=hiddivcontent.ClientID %>').val()).dialog({ width: 700, modal: true });
         }
         function pageLoad(sender, args) {
 
@@ -226,7 +240,7 @@
                                                         <input type="hidden" id="hidComponentName" runat="server" value='<%# Container.DataItem("ComponentName")%>' />
                                                         <input type="hidden" id="hidComponentCode" runat="server" value='<%# Container.DataItem("ComponentCode")%>' />
                                                     </td>
-                                                    <td align="left">
+                                                    <td align="left" class="thtdEC">
                                                         <asp:ImageButton ID="imgView" Style="padding: 0px" CssClass="NewButton"
                                                             ImageUrl="../Img/view.png" runat="server" ToolTip="Show Components" CommandName="ViewComponents"
                                                             CommandArgument='<%# Container.DataItem("BagNo")%>' />
@@ -313,6 +327,9 @@
                             <input id="btnRegClose" type="button" title="Click to close" accesskey="O" class="NewButton"
                                     value="Close [Alt+O]" style="height: 35px; width: 90px; float: right; margin-left: 10px"
                                     tabindex="23" runat="server" />
+                            <input id="btnExport" type="button" title="Click to export to excel" class="NewButton"
+                                    value="Export" style="height: 35px; width: 90px; float: right; margin-left: 10px"
+                                    onclick="$('#<%=btnExportToExcel.ClientID %>').click();" />
 
                         </div>
                         <input id="hiddivcontent" runat="server" type="hidden" />
