@@ -87,6 +87,8 @@ Public Class BloodBank_SelectBagsWithStatus
 
         ElseIf DRPbagStatus.SelectedItem.Text.Trim.ToLower.Contains("ready") Then
             spnDateControl.Visible = False
+            DRPcomponent.SelectedIndex = 0
+            DRPcomponent.Enabled = True
         Else
             DRPcomponent.SelectedIndex = 0
             DRPcomponent.Enabled = True

@@ -33,6 +33,8 @@ Public Class SelectBagsWithStatusTests
         Assert.Contains("id=""txtFRMdate""", page.Html)
         page.ChooseStatus("R")
         Assert.DoesNotContain("id=""txtFRMdate""", page.Html)
+        Assert.Equal("All", page.Fields()("DRPcomponent"))
+        Assert.DoesNotContain("aspNetDisabled", Regex.Match(page.Html, "<select name=""DRPcomponent""[^>]*>").Value)
         Assert.Contains("$('.thtdEC').css('display','none');", page.Html)
         page.ChooseStatus("E")
         Assert.Equal("All", page.Fields()("DRPcomponent"))
