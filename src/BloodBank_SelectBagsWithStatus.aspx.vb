@@ -58,9 +58,9 @@ Public Class BloodBank_SelectBagsWithStatus
     End Sub
 
     Public Sub LoadComponents()
-        Dim bllLis_Labtestdefinition As New BloodBankBLL()
+        Dim bllBloodbank As New BloodBankBLL()
         Dim dt As New DataTable
-        dt = bllLis_Labtestdefinition.GetBloodComponents
+        dt = bllBloodbank.GetBloodComponents
 
         DRPcomponent.Items.Clear()
         DRPcomponent.DataSource = dt
