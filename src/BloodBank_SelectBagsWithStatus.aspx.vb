@@ -318,11 +318,11 @@ Public Class BloodBank_SelectBagsWithStatus
             txtTOdate.Value = Format(todate, "dd/MM/yyyy")
         Else
             Dim fromdate As New DateTime(Now.Year, Now.Month, 1)
-            Dim thisMonth As New DateTime
-            thisMonth = fromdate.AddMonths(-1)
+            Dim previousMonth As New DateTime
+            previousMonth = fromdate.AddMonths(-1)
             Dim todate As New DateTime
             todate = fromdate.AddDays(-1)
-            txtFRMdate.Value = Format(thisMonth, "dd/MM/yyyy")
+            txtFRMdate.Value = Format(previousMonth, "dd/MM/yyyy")
             txtTOdate.Value = Format(todate, "dd/MM/yyyy")
 
 
