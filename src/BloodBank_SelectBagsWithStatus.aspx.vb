@@ -158,7 +158,7 @@ Public Class BloodBank_SelectBagsWithStatus
         End If
         ' The key is a timestamp plus a random number, so each call registers its own block. A
         ' repeated key in the same request would be ignored as a duplicate.
-        ScriptManager.RegisterClientScriptBlock(Me, Me.[GetType](), DateTime.Now.ToString("yyyyMMddHHmmss") & Rnd(1500), Script, True)
+        ScriptManager.RegisterClientScriptBlock(Me, Me.GetType(), DateTime.Now.ToString("yyyyMMddHHmmss") & Rnd(1500), Script, True)
     End Sub
     ''' <summary>
     ''' The result is inverted. True means the entries are invalid and the caller must stop. This
